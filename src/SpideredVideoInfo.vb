@@ -252,6 +252,7 @@ Public Class SpideredVideoInfo
         Dim MatchedItem As SpideredVideoFormatItem = Nothing
 
         Dim Host As String = New Uri(Me.WebpageUrl).Host.ToLower.Replace("www.", "")
+        If Me.Formats Is Nothing Then Return Nothing
         If (Host.Contains("youtube.com") OrElse Host.Contains("youtu.be")) OrElse Host.Contains("m.youtube.com") Then
             Dim ExtNames() As String = Nothing
             If videoExtensionName.ToLower = "webm" Then ExtNames = New String() {"webm", "m4a"} Else ExtNames = New String() {"m4a", "webm"}
@@ -280,7 +281,7 @@ Public Class SpideredVideoInfo
     ''' Returns the first match, in the order of the qualities and then of the entries.
     ''' </summary>
     Private Function GetVideoQualityInfoWithTags(VideoQuality As enumVideoQuality, Tags() As Array, Optional Qualities As List(Of enumVideoQuality) = Nothing, Optional isRecursion As Boolean = False) As SpideredVideoQualityInfo
-        If Tags Is Nothing Then Return Nothing
+        If Tags Is Nothing OrElse Me.Formats Is Nothing Then Return Nothing
 
         Dim qInfo As New SpideredVideoQualityInfo
 
@@ -301,8 +302,7 @@ Public Class SpideredVideoInfo
                     Dim AudioItem As SpideredBasicVideoInfo = Nothing
 
                     For Each VideoTag As String In VideoTags
-                        ' The first listed ID present in Formats wins. Formats must not be
-                        ' Nothing, because FirstOrDefault throws on it.
+                        ' The first listed ID present in Formats wins.
                         If VideoItem Is Nothing Then VideoItem = Me.Formats.FirstOrDefault(Function(x) x.FormatID = VideoTag)
                     Next
                     For Each audioTag As String In AudioTags

@@ -144,6 +144,15 @@ Public Class SpideredVideoInfoTests
         Assert.Null(Video("https://example.com/v/1", Format("hd", "mp4")).GetVideoQualityInfo(enumVideoQuality.Quality_HD))
     End Sub
 
+    <Fact>
+    Sub LookupsWithoutAFormatList_GiveNothing()
+        Dim v = Video(YouTubeUrl)
+        v.Formats = Nothing
+
+        Assert.Null(v.GetVideoQualityInfo(enumVideoQuality.Quality_HD))
+        Assert.Null(v.GetYouTubeDashAudioItem("mp4"))
+    End Sub
+
     <Theory>
     <InlineData("webm", "251")>
     <InlineData("mp4", "140")>
