@@ -115,7 +115,7 @@ Public Class SpideredVideoInfo
             Me.Host = New Uri(Me.WebpageUrl).Host.ToLower.Replace("www.", "")
 
             ' A format is copied in only when there is no direct HTTP video URL.
-            If DirectCast(Me.ProtocolType, enumProtocolType) <> enumProtocolType.Protocol_HTTP OrElse String.IsNullOrEmpty(Me.VideoUrl) Then
+            If Me.ProtocolType <> enumProtocolType.Protocol_HTTP OrElse String.IsNullOrEmpty(Me.VideoUrl) Then
                 Dim mergedSmallVideoItem As SpideredVideoFormatItem = Nothing
                 Dim smallestSize As Integer = 0
 
