@@ -96,7 +96,7 @@ Public Class SpideredVideoInfo
 
         For Each objProp As System.Reflection.PropertyInfo In objPropertyInfos
             Dim prop As System.Reflection.PropertyInfo = Me.GetType.GetProperty(objProp.Name)
-            Dim orginalValue As String = prop.GetValue(Me, Nothing).ToString()
+            Dim originalValue As String = prop.GetValue(Me, Nothing).ToString()
             Dim targetValue As String = objProp.GetValue(obj, Nothing).ToString()
 
             If Not excludeProperties.Contains(prop.Name) AndAlso Not String.IsNullOrEmpty(targetValue) Then
@@ -116,8 +116,8 @@ Public Class SpideredVideoInfo
 
             ' A format is copied in only when there is no direct HTTP video URL.
             If Me.ProtocolType <> enumProtocolType.Protocol_HTTP OrElse String.IsNullOrEmpty(Me.VideoUrl) Then
-                Dim mergedSmallVideoItem As SpideredVideoFormatItem = Nothing
-                Dim smallestSize As Integer = 0
+                Dim widestMergedItem As SpideredVideoFormatItem = Nothing
+                Dim widestWidth As Integer = 0
 
                 Dim excludeProperties As List(Of String) = Nothing
                 If Me.Formats IsNot Nothing Then
@@ -126,19 +126,19 @@ Public Class SpideredVideoInfo
                             ' Keeps the widest single-file HTTP format with both video and audio.
                             ' Because the test is >=, a later format wins a tie, and width 0 still
                             ' qualifies.
-                            If item.Width >= smallestSize Then
-                                mergedSmallVideoItem = item
-                                smallestSize = item.Width
+                            If item.Width >= widestWidth Then
+                                widestMergedItem = item
+                                widestWidth = item.Width
                             End If
                         End If
                     Next
                 End If
 
-                If mergedSmallVideoItem IsNot Nothing Then
+                If widestMergedItem IsNot Nothing Then
                     ' The page's own title, duration and suggested name are kept over the
                     ' format's.
                     excludeProperties = New List(Of String)() From {"Title", "Duration", "SuggestedName"}
-                    CopyFrom(mergedSmallVideoItem, excludeProperties)
+                    CopyFrom(widestMergedItem, excludeProperties)
                 End If
             End If
 
@@ -150,13 +150,13 @@ Public Class SpideredVideoInfo
             ' segments.
             If Me.Segments IsNot Nothing Then
                 Dim totalSize As Long = 0
-                Dim allSizeIsAvaliable As Boolean = True
+                Dim allSizesAreAvailable As Boolean = True
 
                 For Each seg As SpideredVideoSegmentItem In Me.Segments
                     If seg.FileSize > 0 Then
                         totalSize += seg.FileSize
                     Else
-                        allSizeIsAvaliable = False
+                        allSizesAreAvailable = False
                     End If
 
                     If String.IsNullOrEmpty(HttpHeaderCookie) AndAlso Not String.IsNullOrEmpty(seg.HttpHeaderCookie) Then
@@ -174,7 +174,7 @@ Public Class SpideredVideoInfo
 
                 ' FileSize becomes the sum only if every segment reports a size above zero. Sizes
                 ' 10 and 0 leave FileSize unchanged, and an empty array sets it to 0.
-                If allSizeIsAvaliable Then
+                If allSizesAreAvailable Then
                     Me.FileSize = totalSize
                 End If
             End If
