@@ -119,7 +119,6 @@ Public Class SpideredVideoInfo
                 Dim widestMergedItem As SpideredVideoFormatItem = Nothing
                 Dim widestWidth As Integer = 0
 
-                Dim excludeProperties As List(Of String) = Nothing
                 If Me.Formats IsNot Nothing Then
                     For Each item As SpideredVideoFormatItem In Me.Formats
                         If item.ProtocolType = enumProtocolType.Protocol_HTTP AndAlso Not item.IsDash AndAlso item.HashVideoAndAudio Then
@@ -137,8 +136,7 @@ Public Class SpideredVideoInfo
                 If widestMergedItem IsNot Nothing Then
                     ' The page's own title, duration and suggested name are kept over the
                     ' format's.
-                    excludeProperties = New List(Of String)() From {"Title", "Duration", "SuggestedName"}
-                    CopyFrom(widestMergedItem, excludeProperties)
+                    CopyFrom(widestMergedItem, New List(Of String)() From {"Title", "Duration", "SuggestedName"})
                 End If
             End If
 
