@@ -244,9 +244,9 @@ Public Class SpideredVideoInfo
     ''' wins. If no extension has one, the highest bitrate across both is used, with ties keeping
     ''' the earlier item. Bitrate 0 is never picked, and the extension match is case-sensitive.
     ''' </summary>
-    Function GetYouTubeDashAudioItem(videoExtensionName As String, Optional expexpectBitrate As Integer = 128) As SpideredVideoFormatItem
+    Function GetYouTubeDashAudioItem(videoExtensionName As String, Optional expectedBitrate As Integer = 128) As SpideredVideoFormatItem
         Dim MaxBitrate As Integer = 0
-        Dim MaxSizeItem As SpideredVideoFormatItem = Nothing
+        Dim MaxBitrateItem As SpideredVideoFormatItem = Nothing
         Dim MatchedItem As SpideredVideoFormatItem = Nothing
 
         Dim Host As String = New Uri(Me.WebpageUrl).Host.ToLower.Replace("www.", "")
@@ -258,10 +258,10 @@ Public Class SpideredVideoInfo
             For Each ExtensionName As String In ExtNames
                 For Each item As SpideredVideoFormatItem In Me.Formats
                     If item.IsDashAudio AndAlso item.ExtensionName = ExtensionName Then
-                        If expexpectBitrate = item.AudioBitrate Then MatchedItem = item
+                        If expectedBitrate = item.AudioBitrate Then MatchedItem = item
                         If item.AudioBitrate > MaxBitrate Then
                             MaxBitrate = item.AudioBitrate
-                            MaxSizeItem = item
+                            MaxBitrateItem = item
                         End If
                     End If
                 Next
@@ -269,7 +269,7 @@ Public Class SpideredVideoInfo
                 If MatchedItem IsNot Nothing Then Return MatchedItem
             Next
 
-            If MatchedItem Is Nothing Then MatchedItem = MaxSizeItem
+            If MatchedItem Is Nothing Then MatchedItem = MaxBitrateItem
         End If
 
         Return MatchedItem
