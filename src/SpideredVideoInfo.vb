@@ -315,9 +315,9 @@ Public Class SpideredVideoInfo
                 Else
 
                     If Not String.IsNullOrEmpty(str) Then
-                        Dim Tags2() As String = str.Split(","c)
+                        Dim AlternativeTags() As String = str.Split(","c)
 
-                        For Each Tag As String In Tags2
+                        For Each Tag As String In AlternativeTags
                             Dim Item As SpideredVideoFormatItem = Me.Formats.FirstOrDefault(Function(x) x.FormatID = Tag)
 
                             If Item IsNot Nothing Then
