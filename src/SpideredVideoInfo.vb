@@ -30,7 +30,7 @@ Public Class SpideredVideoInfo
     Public Overrides Function ToString() As String
         Dim str As New System.Text.StringBuilder
 
-        str.AppendLine(String.Format("********* SpideredVideoInfo ***********"))
+        str.AppendLine("********* SpideredVideoInfo ***********")
         str.AppendLine(String.Format("{0,-20}: {1}", "WebpageUrl", Me.WebpageUrl))
 
         ' When ErrorMessage is set and VideoUrl is empty, only the page URL and the error are
@@ -80,7 +80,7 @@ Public Class SpideredVideoInfo
             str.AppendLine(String.Format("{0,-20}: {1}", "Segments", 0))
         End If
 
-        str.AppendLine("" + vbCrLf)
+        str.AppendLine(vbCrLf)
 
         Return str.ToString
     End Function
