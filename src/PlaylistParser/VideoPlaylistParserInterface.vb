@@ -6,7 +6,7 @@ Public Interface VideoPlaylistParserInterface
     ''' <summary>
     ''' Check whether a url from a website is playlist or not
     ''' </summary>
-    Function [IsPlaylist](uri As Uri) As Boolean
+    Function IsPlaylist(uri As Uri) As Boolean
     ''' <summary>
     ''' Get a list of all columns' Name
     ''' </summary>
@@ -16,6 +16,6 @@ Public Interface VideoPlaylistParserInterface
     ''' </summary>
     ''' <param name="webpageUrl">The url of Video playlist Webpage</param>
     ''' <param name="page">Page Number - First Page is one</param>
-    Function [GetList](webpageUrl As String, page As Integer) As PlaylistVideoInfo
+    Function GetList(webpageUrl As String, page As Integer) As PlaylistVideoInfo
 End Interface
 End Namespace
