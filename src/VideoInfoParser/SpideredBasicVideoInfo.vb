@@ -4,35 +4,19 @@ Namespace VideoInfoParser
 ''' not Nothing, because SpideredVideoInfo.CopyFrom calls ToString on each of them.
 ''' </summary>
 Public Class SpideredBasicVideoInfo
-    Sub New()
-        Me.WebpageUrl = String.Empty
-        Me.VideoUrl = String.Empty
-        Me.VideoID = String.Empty
-        Me.Title = String.Empty
-        Me.FormatID = String.Empty
-        Me.FormatName = String.Empty
-        Me.FormatNote = String.Empty
-        Me.ExtensionName = String.Empty
-        Me.VideoCodec = String.Empty
-        Me.AudioCodec = String.Empty
-        Me.HttpHeaderUserAgent = String.Empty
-        Me.HttpHeaderCookie = String.Empty
-        Me.HttpHeaderReferer = String.Empty
-    End Sub
-
-    Public Property WebpageUrl As String
-    Public Property VideoUrl As String
-    Public Property VideoID As String
-    Public Property Title As String
-    Public Property FormatID As String
-    Public Property FormatName As String
-    Public Property FormatNote As String
-    Public Property ExtensionName As String
-    Public Property VideoCodec As String
-    Public Property AudioCodec As String
-    Public Property HttpHeaderUserAgent As String
-    Public Property HttpHeaderCookie As String
-    Public Property HttpHeaderReferer As String
+    Public Property WebpageUrl As String = String.Empty
+    Public Property VideoUrl As String = String.Empty
+    Public Property VideoID As String = String.Empty
+    Public Property Title As String = String.Empty
+    Public Property FormatID As String = String.Empty
+    Public Property FormatName As String = String.Empty
+    Public Property FormatNote As String = String.Empty
+    Public Property ExtensionName As String = String.Empty
+    Public Property VideoCodec As String = String.Empty
+    Public Property AudioCodec As String = String.Empty
+    Public Property HttpHeaderUserAgent As String = String.Empty
+    Public Property HttpHeaderCookie As String = String.Empty
+    Public Property HttpHeaderReferer As String = String.Empty
     Public Property ProtocolType As enumProtocolType
     Public Property IsDash As Boolean
     Public Property IsDashVideo As Boolean
